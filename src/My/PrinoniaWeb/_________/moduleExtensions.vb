@@ -32,33 +32,31 @@ Namespace My.PrinoniaWeb.πινακακια
                     ' handling below.
                     wr = wr & ",00"
                 End If
-                If (OμαδοποιησμένοΚαθόριζαΜήκος) Then Μήκος = wr.Length
-                ' Left-pads to exactly Μήκος characters. A longer value keeps only its rightmost
-                ' Μήκος characters.
-                wr = Right(Space(Μήκος) & wr, Μήκος)
                 If Υποδιαστολή = "," Then
                     wr = Replace(wr, ".", ",")
                 Else
                     wr = Replace(wr, ",", ".")
                 End If
                 ' Pads or cuts the text so it ends with exactly Δεκαδικά digits after the
-                ' separator. Example: Δεκαδικά 2 and "12,5" give Gos 3, and Left(..., 5) yields
-                ' "12,50".
-                If Mid(wr, wr.Length - Δεκαδικά, 1) <> "." And Mid(wr, wr.Length - Δεκαδικά, 1) <> "," Then
-                    Dim Gos As Integer = InStr(wr, Υποδιαστολή, CompareMethod.Binary)
+                ' separator, before any width is applied. Example: Δεκαδικά 2 and "12,5" give
+                ' Gos 3, and Left(..., 5) yields "12,50".
+                Dim Gos As Integer = InStr(wr, Υποδιαστολή, CompareMethod.Binary)
+                If wr.Length - Gos <> Δεκαδικά Then
                     wr = wr & "0000000000000000000"
                     wr = Left(wr, Gos + Δεκαδικά)
-                    If (OμαδοποιησμένοΚαθόριζαΜήκος) Then Μήκος = wr.Length
-                    wr = Right(Space(Μήκος) & wr, Μήκος)
                     ' With Δεκαδικά 0 the cut leaves a bare separator ("12,00" becomes "12,"), so
                     ' it is dropped to give "12".
                     If Right(wr, 1) = "." Then wr = wr.Replace(".", "")
                     If Right(wr, 1) = "," Then wr = wr.Replace(",", "")
                 End If
+                If (OμαδοποιησμένοΚαθόριζαΜήκος) Then Μήκος = wr.Length
+                ' Left-pads to exactly Μήκος characters. A longer value keeps only its rightmost
+                ' Μήκος characters.
+                wr = Right(Space(Μήκος) & wr, Μήκος)
                 Return (wr)
 
             Catch ex As Exception
-                Return (Space(Μήκος - 1) & "0")
+                Return (Space(Math.Max(Μήκος - 1, 0)) & "0")
             End Try
         End Function
 
