@@ -16,16 +16,16 @@ Namespace My.PrinoniaWeb.πινακακια
         Function γιαSQLΑριθμο(ByVal Num As Object, Δεκαδικά As Integer, Μήκος As Integer, Υποδιαστολή As String) As String
 
             Try
-                Dim OμαδοποιησμένοΚαθόριζαΜήκος As Boolean = False
-                If Μήκος = 0 Then OμαδοποιησμένοΚαθόριζαΜήκος = True
-                ''αν OμαδοποιησμένοΚαθόριζαΜήκος κρατάει σε Μήκος το μήκος του αριθμού με τις υποδιαστολές '
+                Dim ΑυτόματοΜήκος As Boolean = False
+                If Μήκος = 0 Then ΑυτόματοΜήκος = True
+                ''αν ΑυτόματοΜήκος κρατάει σε Μήκος το μήκος του αριθμού με τις υποδιαστολές '
                 ''δλδ το μήκος που χρειάζεται ο αριθμός.'
 
-                Dim aj As Decimal = CDec(Num.ToString.Replace(".", ","))
+                Dim αριθμός As Decimal = CDec(Num.ToString.Replace(".", ","))
                 ' Math.Round on a Decimal rounds halves to the even digit by default, so 2.345
                 ' with two decimals gives 2.34, not 2.35.
-                aj = Math.Round(aj, Δεκαδικά)
-                Dim wr As String = aj.ToString
+                αριθμός = Math.Round(αριθμός, Δεκαδικά)
+                Dim wr As String = αριθμός.ToString
                 ''ΥΠΟΛΟΓΙΣΜΟΣ ΕΝΟΣ ΜΗΚΟΥΣ ΑΡΙΘΜΟΥ ΓΙΑ ΒΑΛΕΙ ΤΑ ΚΕΝΑ'
                 If (InStr(wr, ".", CompareMethod.Binary) = 0 And InStr(wr, ",", CompareMethod.Binary) = 0) Then
                     ' A whole number carries no separator, so one is added here for the decimal
@@ -39,17 +39,17 @@ Namespace My.PrinoniaWeb.πινακακια
                 End If
                 ' Pads or cuts the text so it ends with exactly Δεκαδικά digits after the
                 ' separator, before any width is applied. Example: Δεκαδικά 2 and "12,5" give
-                ' Gos 3, and Left(..., 5) yields "12,50".
-                Dim Gos As Integer = InStr(wr, Υποδιαστολή, CompareMethod.Binary)
-                If wr.Length - Gos <> Δεκαδικά Then
+                ' ΘέσηΥποδιαστολής 3, and Left(..., 5) yields "12,50".
+                Dim ΘέσηΥποδιαστολής As Integer = InStr(wr, Υποδιαστολή, CompareMethod.Binary)
+                If wr.Length - ΘέσηΥποδιαστολής <> Δεκαδικά Then
                     wr = wr & "0000000000000000000"
-                    wr = Left(wr, Gos + Δεκαδικά)
+                    wr = Left(wr, ΘέσηΥποδιαστολής + Δεκαδικά)
                     ' With Δεκαδικά 0 the cut leaves a bare separator ("12,00" becomes "12,"), so
                     ' it is dropped to give "12".
                     If Right(wr, 1) = "." Then wr = wr.Replace(".", "")
                     If Right(wr, 1) = "," Then wr = wr.Replace(",", "")
                 End If
-                If (OμαδοποιησμένοΚαθόριζαΜήκος) Then Μήκος = wr.Length
+                If (ΑυτόματοΜήκος) Then Μήκος = wr.Length
                 ' Left-pads to exactly Μήκος characters. A longer value keeps only its rightmost
                 ' Μήκος characters.
                 wr = Right(Space(Μήκος) & wr, Μήκος)
@@ -72,11 +72,11 @@ Namespace My.PrinoniaWeb.πινακακια
         Function γιαSQLημερομηνια(ByVal Ημερομηνία As Date) As String
             Try
 
-                Dim wrԈ As String = System.Convert.ToString(Year(Ημερομηνία))
-                Dim wrМ As String = Right("0" & (System.Convert.ToString(Month(Ημερομηνία))), 2)
+                Dim wrΕ As String = System.Convert.ToString(Year(Ημερομηνία))
+                Dim wrΜ As String = Right("0" & (System.Convert.ToString(Month(Ημερομηνία))), 2)
                 Dim wrΗ As String = Right("0" & (System.Convert.ToString(Day(Ημερομηνία))), 2)
 
-                Return "CONVERT(DATETIME, '" & wrԈ & "-" & wrМ & "-" & wrΗ & "', 102)"
+                Return "CONVERT(DATETIME, '" & wrΕ & "-" & wrΜ & "-" & wrΗ & "', 102)"
             Catch ex As Exception
                 ' This text is not a date expression, so a query that embeds it fails at the
                 ' server.
@@ -92,10 +92,10 @@ Namespace My.PrinoniaWeb.πινακακια
 
 
             Try
-                Dim wrԈ As String = System.Convert.ToString(ετοσ)
-                Dim wrМ As String = Right("0" & System.Convert.ToString(μηνας), 2)
+                Dim wrΕ As String = System.Convert.ToString(ετοσ)
+                Dim wrΜ As String = Right("0" & System.Convert.ToString(μηνας), 2)
                 Dim wrΗ As String = Right("0" & System.Convert.ToString(ημερα), 2)
-                Return "CONVERT(DATETIME, '" & wrԈ & "-" & wrМ & "-" & wrΗ & "', 102)"
+                Return "CONVERT(DATETIME, '" & wrΕ & "-" & wrΜ & "-" & wrΗ & "', 102)"
 
             Catch ex As Exception
                 Return ("Error Convert Date To String")
@@ -132,20 +132,20 @@ Namespace My.PrinoniaWeb.πινακακια
 
             ' The Greek culture's decimal separator is a comma, so every "." and "," in the input
             ' becomes a comma before the split below.
-            Dim caldSeparator As String = New CultureInfo("el", False).NumberFormat.NumberDecimalSeparator
+            Dim decimalSeparator As String = New CultureInfo("el", False).NumberFormat.NumberDecimalSeparator
 
             Try
                 If (IsNothing(αριθμος)) Then
                     αριθμος = σεΠεριπτωσηλαθος
                 End If
-                αριθμος = αριθμος.ToString.Replace(".", caldSeparator)
-                αριθμος = αριθμος.ToString.Replace(",", caldSeparator)
+                αριθμος = αριθμος.ToString.Replace(".", decimalSeparator)
+                αριθμος = αριθμος.ToString.Replace(",", decimalSeparator)
             Catch ex As Exception
                 αριθμος = σεΠεριπτωσηλαθος
             End Try
             Dim inStrPositionSeparator As Integer = 0
             Try
-                inStrPositionSeparator = InStr(αριθμος.ToString, caldSeparator)
+                inStrPositionSeparator = InStr(αριθμος.ToString, decimalSeparator)
                 Dim returnValue As Double = 0
                 If inStrPositionSeparator = 0 Then
                     returnValue = CDbl(αριθμος)
